@@ -14,7 +14,7 @@ Imports System.Web.UI.HtmlControls
 Imports ClsWebInventory
 Imports pRoMiSeLanguage
 
-Class Inventory_Report_CRReportSummaryPrepareDocumentFormMaterials
+Public Class Inventory_Report_CRReportSummaryPrepareDocumentFormMaterials
     Inherits System.Web.UI.Page
 
 #Region " Declaration "
@@ -529,41 +529,41 @@ Class Inventory_Report_CRReportSummaryPrepareDocumentFormMaterials
             Case 22
                 index_start = 105
             Case 23
-                index_start = 115
+                index_start = 110
             Case 24
-                index_start = 120
+                index_start = 115
             Case 25
-                index_start = 125
+                index_start = 120
             Case 26
-                index_start = 130
+                index_start = 125
             Case 27
-                index_start = 135
+                index_start = 130
             Case 28
-                index_start = 140
+                index_start = 135
             Case 29
-                index_start = 145
+                index_start = 140
             Case 30
-                index_start = 150
+                index_start = 145
             Case 31
-                index_start = 155
+                index_start = 150
             Case 32
-                index_start = 160
+                index_start = 155
             Case 33
-                index_start = 165
+                index_start = 160
             Case 34
-                index_start = 170
+                index_start = 165
             Case 35
-                index_start = 175
+                index_start = 170
             Case 36
-                index_start = 180
+                index_start = 175
             Case 37
-                index_start = 185
+                index_start = 180
             Case 38
-                index_start = 190
+                index_start = 185
             Case 39
-                index_start = 195
+                index_start = 190
             Case 40
-                index_start = 200
+                index_start = 195
         End Select
         Return index_start
     End Function
