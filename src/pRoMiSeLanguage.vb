@@ -1,0 +1,4 @@
+Namespace pRoMiSeLanguage
+    Public Class Language_Data
+    End Class
+End Namespace
