@@ -104,18 +104,19 @@ Public Class Inventory_Report_CRReportSummaryPrepareDocumentFormMaterials
                 Dim ds_doc As DataSet
                 ds_doc = SearchDocumentSummaryPrefinish()
 
-                Dim rpt As New CrystalDecisions.CrystalReports.Engine.ReportDocument
-                CrReport.Visible = False
-                rpt.Load(crPath)
-                rpt.SetDataSource(ds_doc)
+                Using rpt As New CrystalDecisions.CrystalReports.Engine.ReportDocument
+                    CrReport.Visible = False
+                    rpt.Load(crPath)
+                    rpt.SetDataSource(ds_doc)
 
-                If langID = 2 Then 'Thai
-                    rpt.SetParameterValue("header", "สรุปวัตถุดิบจากสูตรมาตรฐาน")
-                Else
-                    rpt.SetParameterValue("header", "Summary Batch Request Order")
-                End If
+                    If langID = 2 Then 'Thai
+                        rpt.SetParameterValue("header", "สรุปวัตถุดิบจากสูตรมาตรฐาน")
+                    Else
+                        rpt.SetParameterValue("header", "Summary Batch Request Order")
+                    End If
 
-                rpt.ExportToHttpResponse(CrystalDecisions.Shared.ExportFormatType.PortableDocFormat, Response, False, "Document")
+                    rpt.ExportToHttpResponse(CrystalDecisions.Shared.ExportFormatType.PortableDocFormat, Response, False, "Document")
+                End Using
 
             Else
                 If instr <> "" Then
@@ -158,40 +159,41 @@ Public Class Inventory_Report_CRReportSummaryPrepareDocumentFormMaterials
                     Dim ds_doc As DataSet
                     ds_doc = GenarateDataset(ArrayDocID, ArrayDocShopID)
 
-                    Dim rpt As New CrystalDecisions.CrystalReports.Engine.ReportDocument
-                    CrReport.Visible = False
-                    rpt.Load(crPath)
-                    rpt.SetDataSource(ds_doc)
+                    Using rpt As New CrystalDecisions.CrystalReports.Engine.ReportDocument
+                        CrReport.Visible = False
+                        rpt.Load(crPath)
+                        rpt.SetDataSource(ds_doc)
 
-                    If Request.QueryString("DocumentTypeID") = 1002 Then
-                        If langID = 2 Then 'Thai
-                            rpt.SetParameterValue("header", "สรุปวัตถุดิบจาก เอกสารโอนเบเกอรี่")
+                        If Request.QueryString("DocumentTypeID") = 1002 Then
+                            If langID = 2 Then 'Thai
+                                rpt.SetParameterValue("header", "สรุปวัตถุดิบจาก เอกสารโอนเบเกอรี่")
+                            Else
+                                rpt.SetParameterValue("header", "Summary Batch Request Order")
+                            End If
+
+
                         Else
-                            rpt.SetParameterValue("header", "Summary Batch Request Order")
+                            If langID = 2 Then 'Thai
+                                rpt.SetParameterValue("header", "สรุปวัตถุดิบจาก เอกสารโอนย้ายสินค้า")
+                            Else
+                                rpt.SetParameterValue("header", "Summary Batch Request Order")
+                            End If
                         End If
+                        If Request.Params("exAction") = 1 Then  'Export PDF
+                            rpt.ExportToHttpResponse(CrystalDecisions.Shared.ExportFormatType.PortableDocFormat, Response, False, "Document")
 
+                        ElseIf Request.Params("exAction") = 2 Then  'Export Excel
+                            rpt.ExportToHttpResponse(CrystalDecisions.Shared.ExportFormatType.Excel, Response, False, "Document")
 
-                    Else
-                        If langID = 2 Then 'Thai
-                            rpt.SetParameterValue("header", "สรุปวัตถุดิบจาก เอกสารโอนย้ายสินค้า")
-                        Else
-                            rpt.SetParameterValue("header", "Summary Batch Request Order")
                         End If
-                    End If
-                    If Request.Params("exAction") = 1 Then  'Export PDF
-                        rpt.ExportToHttpResponse(CrystalDecisions.Shared.ExportFormatType.PortableDocFormat, Response, False, "Document")
-
-                    ElseIf Request.Params("exAction") = 2 Then  'Export Excel
-                        rpt.ExportToHttpResponse(CrystalDecisions.Shared.ExportFormatType.Excel, Response, False, "Document")
-
-                    End If
+                    End Using
 
                 End If
 
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 

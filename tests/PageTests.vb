@@ -42,6 +42,9 @@ Public Class PageTests
                      vbTab & "Dept" & vbTab & "Milk" & vbTab & vbTab & vbLf &
                      "1" & vbTab & "T004" & vbTab & "Fresh Milk" & vbTab & "Bottle" & vbTab & "2.00" & vbLf,
                      Report("exAction=1&LangID=1&chk=901-1,902-1", "PortableDocFormat"))
+        ' A document without its shop fails the request and does not come back as the plain form.
+        Dim failure As Net.WebException = Assert.Throws(Of Net.WebException)(Function() Fetch("exAction=1&LangID=1&chk=901", ""))
+        Assert.Equal(Net.HttpStatusCode.InternalServerError, CType(failure.Response, Net.HttpWebResponse).StatusCode)
     End Sub
 
     <Fact>

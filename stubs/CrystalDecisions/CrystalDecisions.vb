@@ -17,6 +17,7 @@ End Namespace
 
 Namespace CrystalDecisions.CrystalReports.Engine
     Public Class ReportDocument
+        Implements IDisposable
         Private tableName As String
         Private ReadOnly columns As New List(Of String())
         Private ReadOnly parameters As New Dictionary(Of String, Object)
@@ -56,6 +57,13 @@ Namespace CrystalDecisions.CrystalReports.Engine
             response.Flush()
             response.SuppressContent = True ' Mono's End does not always stop the page from rendering after it
             response.End()
+        End Sub
+
+        ' Releases the loaded template and data source.
+        Public Sub Dispose() Implements IDisposable.Dispose
+            columns.Clear()
+            parameters.Clear()
+            source = Nothing
         End Sub
     End Class
 End Namespace
